@@ -14,7 +14,7 @@ Public Class cUserDefault
     Public Sub ShowDirectX3DForm()
         MyForm = New Form
         AddHandler MyForm.KeyPress, Sub(sender, e) MyKey = AscW(e.KeyChar)
-        AddHandler MyForm.FormClosed, Sub(sender, e) MyKey = 27
+        AddHandler MyForm.FormClosed, Sub(sender, e) MyKey = Keys.Escape
         MyForm.Show()
     End Sub
 

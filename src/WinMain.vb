@@ -79,7 +79,7 @@ Friend Module WinMain
 
         Do
             ' Escape ends the loop only after the current frame finishes.
-            If MYUSER.GetKeyAsci = 27 Then
+            If MYUSER.GetKeyAsci = Keys.Escape Then
                 WeiterGo = True
             End If
             ' While the device is lost, no drawing is done; messages are only pumped so the reset
